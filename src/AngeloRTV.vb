@@ -11,7 +11,7 @@ Declare Function AngeloRTV_Software_Reset Lib "AngeloRTV.DLL" (ByVal PortNo As S
 ''' Read_Serial, EEPROM, WDT and Trigger_Start take a card number rather than a port number.
 ''' </summary>
 Declare Function AngeloRTV_Read_Serial Lib "AngeloRTV.DLL" (ByVal CardNo As Short, ByRef HighByte As Integer, ByRef LowByte As Integer) As Short
-Declare Function AngeloRTV_Get_Version Lib "AngeloRTV.DLL" (ByRef DriverVersion As Integer, ByRef DLLVersion As Integer, ByRef Reserved As Integer)
+Declare Function AngeloRTV_Get_Version Lib "AngeloRTV.DLL" (ByRef DriverVersion As Integer, ByRef DLLVersion As Integer, ByRef Reserved As Integer) As Short
 Declare Function AngeloRTV_Set_Image_Config Lib "AngeloRTV.DLL" (ByVal PortNo As Short, ByVal ConfigIndex As Byte, ByVal Value As Byte) As Short
 Declare Function AngeloRTV_Get_Image_Config Lib "AngeloRTV.DLL" (ByVal PortNo As Short, ByVal ConfigIndex As Byte, ByRef Value As Byte) As Short
 Declare Function AngeloRTV_Set_Color_Format Lib "AngeloRTV.DLL" (ByVal PortNo As Short, ByVal ColorFormat As Byte) As Short
@@ -19,7 +19,7 @@ Declare Function AngeloRTV_Get_Color_Format Lib "AngeloRTV.DLL" (ByVal PortNo As
 Declare Function AngeloRTV_Set_Video_Format Lib "AngeloRTV.DLL" (ByVal PortNo As Short, ByVal Value As Byte) As Short
 Declare Function AngeloRTV_Get_Video_Format Lib "AngeloRTV.DLL" (ByVal PortNo As Short, ByRef Value As Byte) As Short
 Declare Function AngeloRTV_Set_Image_Geometric Lib "AngeloRTV.DLL" (ByVal PortNo As Short, ByVal X_Offset As Integer, ByVal Y_Offset As Integer, ByVal X_Active As Integer, ByVal Y_Active As Integer, ByVal X_Scale As Double, ByVal Y_Scale As Double) As Short
-Declare Function AngeloRTV_Detect_Video_Format Lib "AngeloRTV.DLL" (ByVal PortNo As Object, ByRef Value As Byte)
+Declare Function AngeloRTV_Detect_Video_Format Lib "AngeloRTV.DLL" (ByVal PortNo As Short, ByRef Value As Byte) As Short
 Declare Function AngeloRTV_Capture_Start Lib "AngeloRTV.DLL" (ByVal PortNo As Short, ByVal CaptureNo As Integer) As Short
 Declare Function AngeloRTV_Capture_Stop Lib "AngeloRTV.DLL" (ByVal PortNo As Short) As Short
 Declare Function AngeloRTV_Select_Channel Lib "AngeloRTV.DLL" (ByVal PortNo As Short, ByVal Multiplex As Short) As Short
